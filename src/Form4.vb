@@ -11,10 +11,10 @@ Public Class Form4
             ' Windows registry (start with windows part)
             rgkLocal = Registry.LocalMachine.CreateSubKey("Software\Microsoft\Windows\CurrentVersion\Run", RegistryKeyPermissionCheck.ReadWriteSubTree)
             If CheckBox1.Checked = True Then
-                rgkLocal.SetValue("GALMEZA Auto Clicker", Application.ExecutablePath & " 1")
+                rgkLocal.SetValue("GALMEZA Auto Clicker", """" & Application.ExecutablePath & """ 1")
             Else
-                ' DeleteValue throws when the value is absent; the Try swallows that.
-                rgkLocal.DeleteValue("GALMEZA Auto Clicker")
+                ' False: a value that is already absent is no error, so the key is still closed.
+                rgkLocal.DeleteValue("GALMEZA Auto Clicker", False)
             End If
             rgkLocal.Close()
         Catch ex As Exception
@@ -35,8 +35,8 @@ Public Class Form4
                 rgkLocal.Close()
 
                 rgkLocal = Registry.ClassesRoot.CreateSubKey("PGACScriptFile\shell\open\command", RegistryKeyPermissionCheck.ReadWriteSubTree)
-                ' Windows replaces %1 with the opened file's path.
-                rgkLocal.SetValue("", Application.ExecutablePath & " %1")
+                ' Windows replaces %1 with the opened file's path; the quotes keep paths with spaces whole.
+                rgkLocal.SetValue("", """" & Application.ExecutablePath & """ ""%1""")
                 rgkLocal.Close()
 
                 rgkLocal = Registry.ClassesRoot.CreateSubKey("PGACScriptFile\shell\OpenWithPGAC", RegistryKeyPermissionCheck.ReadWriteSubTree)
@@ -45,7 +45,7 @@ Public Class Form4
                 rgkLocal.Close()
 
                 rgkLocal = Registry.ClassesRoot.CreateSubKey("PGACScriptFile\shell\OpenWithPGAC\command", RegistryKeyPermissionCheck.ReadWriteSubTree)
-                rgkLocal.SetValue("", Application.ExecutablePath & " %1")
+                rgkLocal.SetValue("", """" & Application.ExecutablePath & """ ""%1""")
                 rgkLocal.Close()
             Else
                 ' This throws if PGACScriptFile is missing, and then .pgac is left in place.

@@ -54,9 +54,11 @@ Public Class Form4Tests
     Public Sub OkWithAllTickedStoresThemAndCloses()
         Assert.True(Save(True).IsDisposed)
         Assert.Equal("True", Confirm())
-        Assert.Equal({Application.ExecutablePath & " 1"}, RunValues())
+        Assert.Equal({"""" & Application.ExecutablePath & """ 1"}, RunValues())
         Assert.Equal("PGACScriptFile", Registry.ClassesRoot.OpenSubKey(".pgac").GetValue(""))
-        Assert.Equal(Application.ExecutablePath & " %1", Registry.ClassesRoot.OpenSubKey("PGACScriptFile\shell\open\command").GetValue(""))
+        For Each verb As String In {"open", "OpenWithPGAC"}
+            Assert.Equal("""" & Application.ExecutablePath & """ ""%1""", Registry.ClassesRoot.OpenSubKey("PGACScriptFile\shell\" & verb & "\command").GetValue(""))
+        Next
     End Sub
 
     <Fact>
@@ -79,7 +81,7 @@ Public Class Form4Tests
         Assert.Null(Registry.ClassesRoot.OpenSubKey("PGACScriptFile"))
     End Sub
 
-    ' DeleteValue and DeleteSubKeyTree throw on a registry that holds neither; OK goes on.
+    ' DeleteSubKeyTree throws on a registry that holds no association; OK goes on.
     <Fact>
     Public Sub OkWithNothingToRemoveStillStoresConfirmAndCloses()
         Assert.True(Save(False).IsDisposed)
